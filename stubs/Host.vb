@@ -2,7 +2,7 @@
 
 Module Host
     Sub Main(args As String())
-        HostApplicationServices.WorkingDatabase = New Database(args(1))
+        HostApplicationServices.WorkingDatabase = New Database(IO.File.ReadAllLines(args(1)))
         Dim plugIn As Assembly = Assembly.LoadFrom(args(0))
         Dim extension As IExtensionApplication = Activator.CreateInstance(plugIn.GetCustomAttribute(Of ExtensionApplicationAttribute).Type)
         extension.Initialize()
@@ -107,8 +107,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly TransactionManager As Object = New With {.StartTransaction = New Transaction}
         Friend ReadOnly Objects As New Dictionary(Of String, DBObject)
         Friend ReadOnly CivilDocument As New Autodesk.AECC.Interop.UiLand.IAeccDocument
-        Public Sub New(path As String)
-            For Each line As String In IO.File.ReadAllLines(path)
+        Public Sub New(lines As String())
+            For Each line As String In lines
                 Dim p As String() = line.Split(" "c)
                 If p(0) = "Alignment" Then Objects(p(1)) = New Alignment With {.Handle = p(1)}
                 If p(0) = "PointEntity" Then Objects(p(1)) = New PointEntity With {.Handle = p(1), .Location = New Point3d With {.X = Val(p(2)), .Y = Val(p(3)), .Z = Val(p(4))}}

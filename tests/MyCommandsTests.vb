@@ -1,5 +1,5 @@
 ''' <summary>
-''' LABELAPP's jobs through MyCommands as the host calls them, with stubs/ as the host.
+''' LABELAPP's jobs through MyCommands, with stubs/ as the host.
 ''' </summary>
 Public Class MyCommandsTests
 
@@ -15,10 +15,10 @@ Public Class MyCommandsTests
     End Function
 
     ''' <summary>
-    ''' STAOFF on the sample drawing, each open dialog handed to answer; | is a line end in picks and result.
+    ''' STAOFF on a drawing of two points, each open dialog handed to answer; | ends a line.
     ''' </summary>
     Private Function StationOffset(answer As Action(Of System.Windows.Forms.Form), picks As String) As String
-        HostApplicationServices.WorkingDatabase = New Database("stubs/Sample.txt")
+        HostApplicationServices.WorkingDatabase = New Database({"Alignment 2A4", "PointEntity 3B1 1 2 3", "PointEntity 3B2 4 5 6", "StationOffsetLabelStyle Standard", "StationOffsetLabelStyle Offset"})
         Dim commands As MyCommands = Loaded()
         Dim timer As New System.Windows.Forms.Timer With {.Enabled = True}
         AddHandler timer.Tick, Sub() System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Where(Function(form) form.Visible).ToList().ForEach(answer)
@@ -45,10 +45,9 @@ Public Class MyCommandsTests
 
     <Test>
     Public Sub StationOffsetLabelsEachPointWithTheChosenStyle()
-        Dim sent As String = StationOffset(Sub(form) Answer(form, "OK", 1), "3B1 0 0 0|2A4 7 8 9|3B1 1 1 0|3B2 1 1 0||")
-        Assert.That(New Civil3dConnect().ConnectCivDoc().Settings.AlignmentCommandsSettings.AddAlignOffXYLblSettings.StyleSettings.StationOffsetLabelStyle.Value, [Is].EqualTo("Station and Offset"))
         Dim label As String = "(setq enal (list (handent ""2A4"") (list 7 8 9)))|(setq pt (list {0}))(setq enpt (list (handent ""{1}"") (list 1 1 0)))|(command ""ADDALIGNOFFXYLBL"" enal pt enpt"""")|Select a Cogopoint object or <exit>: "
-        Assert.That(sent, Does.EndWith("not an alignment: Select an Alignment object or <exit>: Select a Cogopoint object or <exit>: " & String.Format(label, "1005 2010 101", "3B1") & String.Format(label, "1040 1985 99", "3B2")))
+        Assert.That(StationOffset(Sub(form) Answer(form, "OK", 1), "3B1 0 0 0|2A4 7 8 9|3B1 1 1 0|3B2 1 1 0||"), Does.EndWith("not an alignment: Select an Alignment object or <exit>: Select a Cogopoint object or <exit>: " & String.Format(label, "1 2 3", "3B1") & String.Format(label, "4 5 6", "3B2")))
+        Assert.That(New Civil3dConnect().ConnectCivDoc().Settings.AlignmentCommandsSettings.AddAlignOffXYLblSettings.StyleSettings.StationOffsetLabelStyle.Value, [Is].EqualTo("Offset"))
     End Sub
 
     <Test>
