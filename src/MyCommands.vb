@@ -131,11 +131,11 @@ Public Class MyCommands
                             az = alg.Location.Z
                             ' The handle is turned back into an entity name by handent inside
                             ' AutoLISP.
-                            CivDoc.SendCommand("(setq enal (list (handent """ & handalign & """) (list " & cx & " " & cy & " " & cz & ")))" & vbCr)
+                            CivDoc.SendCommand(FormattableString.Invariant($"(setq enal (list (handent ""{handalign}"") (list {cx} {cy} {cz})))") & vbCr)
                             ' The point's own location, not the pick point, gives the position
                             ' that is labelled.
-                            CivDoc.SendCommand("(setq pt (list " & ax.ToString & " " & ay.ToString & " " & az.ToString & "))")
-                            CivDoc.SendCommand("(setq enpt (list (handent """ & pointalign & """) (list " & px & " " & py & " " & pz & ")))" & vbCr)
+                            CivDoc.SendCommand(FormattableString.Invariant($"(setq pt (list {ax} {ay} {az}))"))
+                            CivDoc.SendCommand(FormattableString.Invariant($"(setq enpt (list (handent ""{pointalign}"") (list {px} {py} {pz})))") & vbCr)
                             ' The trailing empty string answers the command's next prompt with
                             ' Enter and ends it.
                             CivDoc.SendCommand("(command ""ADDALIGNOFFXYLBL"" enal pt enpt"""")" & vbCr)
