@@ -66,7 +66,7 @@ Public Class MyCommands
         Dim py As Double
         Dim pz As Double
         Dim handalign As String
-        Dim pointalign As String
+        Dim handpoint As String
         Dim looper As Boolean = True
         Select Case Application.ShowModalDialog(LabelForm)
             Case DialogResult.OK
@@ -122,7 +122,7 @@ Public Class MyCommands
                         Try
                             Dim alg As Autodesk.Civil.Land.DatabaseServices.PointEntity
                             alg = acTrans.GetObject(r2.ObjectId, OpenMode.ForRead)
-                            pointalign = alg.Handle.ToString
+                            handpoint = alg.Handle.ToString
                             px = r2.PickedPoint.X
                             py = r2.PickedPoint.Y
                             pz = r2.PickedPoint.Z
@@ -135,7 +135,7 @@ Public Class MyCommands
                             ' The point's own location, not the pick point, gives the position
                             ' that is labelled.
                             CivDoc.SendCommand(FormattableString.Invariant($"(setq pt (list {ax} {ay} {az}))"))
-                            CivDoc.SendCommand(FormattableString.Invariant($"(setq enpt (list (handent ""{pointalign}"") (list {px} {py} {pz})))") & vbCr)
+                            CivDoc.SendCommand(FormattableString.Invariant($"(setq enpt (list (handent ""{handpoint}"") (list {px} {py} {pz})))") & vbCr)
                             ' The trailing empty string answers the command's next prompt with
                             ' Enter and ends it.
                             CivDoc.SendCommand("(command ""ADDALIGNOFFXYLBL"" enal pt enpt"""")" & vbCr)
