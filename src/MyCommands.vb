@@ -120,15 +120,15 @@ Public Class MyCommands
                     End If
                     Using acTrans As Transaction = acCurDb.TransactionManager.StartTransaction
                         Try
-                            Dim alg As Autodesk.Civil.Land.DatabaseServices.PointEntity
-                            alg = acTrans.GetObject(r2.ObjectId, OpenMode.ForRead)
-                            handpoint = alg.Handle.ToString
+                            Dim pnt As Autodesk.Civil.Land.DatabaseServices.PointEntity
+                            pnt = acTrans.GetObject(r2.ObjectId, OpenMode.ForRead)
+                            handpoint = pnt.Handle.ToString
                             px = r2.PickedPoint.X
                             py = r2.PickedPoint.Y
                             pz = r2.PickedPoint.Z
-                            ax = alg.Location.X
-                            ay = alg.Location.Y
-                            az = alg.Location.Z
+                            ax = pnt.Location.X
+                            ay = pnt.Location.Y
+                            az = pnt.Location.Z
                             ' The handle is turned back into an entity name by handent inside
                             ' AutoLISP.
                             CivDoc.SendCommand(FormattableString.Invariant($"(setq enal (list (handent ""{handalign}"") (list {cx} {cy} {cz})))") & vbCr)
