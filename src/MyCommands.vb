@@ -50,11 +50,10 @@ Public Class MyCommands
 
     <CommandMethod("STAOFF", CommandFlags.Session)> _
     Public Sub StationOffset()
-        Dim myc As Civil3dConnect = New Civil3dConnect
         Dim acCurDb As Database
         Dim CivDoc As IAeccDocument
         Dim LabelForm As New LabelSelect
-        CivDoc = myc.ConnectCivDoc
+        CivDoc = New Civil3dConnect().ConnectCivDoc
         acCurDb = HostApplicationServices.WorkingDatabase
         Dim cx As Double
         Dim cy As Double
